@@ -1,0 +1,53 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TextBoxLog As System.Windows.Forms.TextBox
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents LabelLog As System.Windows.Forms.Label
+    Friend WithEvents TextBoxPickup As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents DataGridViewReserve As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewNGword As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewOKword As System.Windows.Forms.DataGridView
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents ButtonDoNGwork As System.Windows.Forms.Button
+    Friend WithEvents LabelHelp As Label
+    Friend WithEvents LabelWorking As Label
+    Friend WithEvents Button2 As Button
+    Friend WithEvents Label2 As Label
+    Friend WithEvents ComboBoxOKdateAdd As ComboBox
+    Friend WithEvents Label3 As Label
+    Friend WithEvents ButtonHelp As Button
+    Friend WithEvents CheckBoxEscape As CheckBox
+    Friend WithEvents ButtonRefresh As Button
+    Friend WithEvents CheckBoxDoDoubleNoReserve As CheckBox
+    Friend WithEvents CheckBoxCmdSendMail As CheckBox
+    Friend WithEvents ButtonTestSendMail As Button
+    Friend WithEvents ButtonTvRockProgram As Button
+    Friend WithEvents ComboBoxNGdateAdd As ComboBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Column1 As DataGridViewTextBoxColumn
+    Friend WithEvents Column2 As DataGridViewTextBoxColumn
+    Friend WithEvents Column3 As DataGridViewTextBoxColumn
+    Friend WithEvents Column4 As DataGridViewTextBoxColumn
+    Friend WithEvents Column5 As DataGridViewTextBoxColumn
+    Friend WithEvents Column6 As DataGridViewTextBoxColumn
+    Friend WithEvents Column7 As DataGridViewTextBoxColumn
+    Friend WithEvents Column8 As DataGridViewTextBoxColumn
+    Friend WithEvents Column9 As DataGridViewTextBoxColumn
+    Friend WithEvents Column10 As DataGridViewTextBoxColumn
+    Friend WithEvents Column11 As DataGridViewTextBoxColumn
+    Friend WithEvents LabelKeyword As Label
+    Friend WithEvents ButtonCmdLog As Button
+    Friend WithEvents CheckBoxKeywordCheck As CheckBox
+    Friend WithEvents ComboBoxSearchNG As ComboBox
+    Friend WithEvents ComboBoxSearchTitle As ComboBox
+    Friend WithEvents ComboBoxSearchOK As ComboBox
+    Friend WithEvents ContextMenuStrip1 As ContextMenuStrip
+    Friend WithEvents Column12 As DataGridViewTextBoxColumn
+    Friend WithEvents Column13 As DataGridViewTextBoxColumn
+    Friend WithEvents Column14 As DataGridViewComboBoxColumn
+    Friend WithEvents Column15 As DataGridViewTextBoxColumn
+    Friend WithEvents Column16 As DataGridViewComboBoxColumn
+End Class
