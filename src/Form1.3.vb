@@ -347,9 +347,9 @@ Partial Public Class Form1
                                     pos = tmpstr.IndexOf("<>", pos + 1)
                                 Loop
                                 ' With no number on the row, the previous row's number plus one is
-                                ' used. Rows 0 and 1 get "1".
+                                ' used. Row 0 gets "1".
                                 If String.IsNullOrEmpty(spreserve3(cnt)._num) Then
-                                    If cnt > 1 Then
+                                    If cnt > 0 Then
                                         spreserve3(cnt)._num = (Val(spreserve3(cnt - 1)._num) + 1).ToString
                                     Else
                                         spreserve3(cnt)._num = "1"

@@ -312,6 +312,7 @@ Partial Public Class Form1
                             Case "TvRock_video_folder", "video_folder" : TvRock_video_folder = datas(1) : log1write("TvRock_video_folder=" & datas(1), 0)
                             Case "NoMail_tuner_name" : NoMail_tuner_name = set_string_array(datas(1)) : log1write("NoMail_tuner_name=" & datas(1), 0)
                             Case "research_movie_rating" : research_movie_rating = Val(datas(1)) : log1write("research_movie_rating=" & datas(1), 0)
+                            Case "movie_rating_URL" : movie_rating_URL = datas(1) : log1write("movie_rating_URL=" & datas(1), 0)
                         End Select
                     End If
                 Next z

@@ -222,7 +222,7 @@ Partial Public Class Form1
         ' InputBox returns an empty string on cancel, so nothing opens.
         If param.Length > 0 Then
             param = "?q=" & HttpUtility.UrlEncode(param)
-            Process.Start("https://www.google.com/search" & param)
+            open_by_shell("https://www.google.com/search" & param)
         End If
     End Sub
 

@@ -523,17 +523,17 @@ Partial Public Class Form1
             End If
             ' A failure to start the browser is ignored without a log entry.
             Try
-                System.Diagnostics.Process.Start(url)
+                open_by_shell(url)
             Catch ex As Exception
             End Try
         ElseIf TVRV_EDCB_URL.Length > 0 Then
             Try
-                System.Diagnostics.Process.Start(TVRV_EDCB_URL)
+                open_by_shell(TVRV_EDCB_URL)
             Catch ex As Exception
             End Try
         ElseIf TVRV_TVMAID_URL.Length > 0 Then
             Try
-                System.Diagnostics.Process.Start(TVRV_TVMAID_URL)
+                open_by_shell(TVRV_TVMAID_URL)
             Catch ex As Exception
             End Try
         End If

@@ -106,7 +106,7 @@ Partial Public Class Form1
                     ' Blocks the UI thread for TvRock_wait milliseconds before the browser is
                     ' opened.
                     System.Threading.Thread.Sleep(TvRock_wait)
-                    System.Diagnostics.Process.Start(url)
+                    open_by_shell(url)
                     DataGridViewReserve.CurrentCell = DataGridViewReserve(c, r)
                     Cursor.Current = Cursors.Default
                     WebBrowser_doing = 0
@@ -122,7 +122,7 @@ Partial Public Class Form1
 
                 Cursor.Current = Cursors.WaitCursor
                 WebBrowser_doing = 1
-                System.Diagnostics.Process.Start(url)
+                open_by_shell(url)
 
                 DataGridViewReserve.CurrentCell = DataGridViewReserve(c, r)
 
@@ -136,7 +136,7 @@ Partial Public Class Form1
     Private Sub ButtonCmdLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCmdLog.Click
         Try
             ' A failure to open the log, such as a missing file, is ignored.
-            System.Diagnostics.Process.Start(CMD_log_filepath)
+            open_by_shell(CMD_log_filepath)
         Catch ex As Exception
 
         End Try

@@ -223,6 +223,7 @@ Partial Public Class Form1
             ' is produced.
             If html.Length > 1000 Then
                 Dim tr_s As Integer = html.IndexOf(">タイトル・詳細<", 0)
+                If tr_s > 0 Then tr_s = html.IndexOf("</tr>", tr_s) ' the rows start after the header row's end
                 Do While tr_s > 0
                     Dim tr_str As String = Instr_pickup(html, "<tr>", "</tr>", tr_s, Int32.MaxValue)
                     If tr_str.IndexOf(">○<") > 0 Then
