@@ -95,6 +95,14 @@ Partial Public Class Form1
                             ' Numeric columns that are absent stay 0 from the ReDim.
                             If tmp2str.Length >= 2 Then
                                 OKword_list(tmp_OKword_count).limit_time = Val(tmp2str(1))
+                                ' 日付で書かれた有効期限（読めない日付は期限なし）
+                                If Not IsNumeric(tmp2str(1)) Then
+                                    Try
+                                        OKword_list(tmp_OKword_count).limit_time = time2unix(tmp2str(1).Trim)
+                                    Catch ex As Exception
+                                        OKword_list(tmp_OKword_count).limit_time = 0
+                                    End Try
+                                End If
                             End If
                             If tmp2str.Length >= 3 Then
                                 OKword_list(tmp_OKword_count).hit_count = Val(tmp2str(2))
@@ -209,11 +217,10 @@ Partial Public Class Form1
                         Dim tmp2str As String() = tmpline(i).Split(vbTab)
 
                         Dim Enable_flag As Integer = 1
+                        Dim Limit_unix As Integer = 0
 
                         ' Only rows with at least four columns can expire.
                         If tmp2str.Length >= 4 Then
-                            Dim Limit_unix As Integer = 0
-
                             If IsNumeric(tmp2str(3)) = True Then
                                 If Val(tmp2str(3)) > 0 Then
                                     Limit_unix = Val(tmp2str(3))
@@ -253,7 +260,7 @@ Partial Public Class Form1
                                 NGword_list(tmp_NGword_count).NGhour = ""
                             End If
                             If tmp2str.Length >= 4 Then
-                                NGword_list(tmp_NGword_count).limit_time = Val(tmp2str(3))
+                                NGword_list(tmp_NGword_count).limit_time = Limit_unix
                             End If
                             If tmp2str.Length >= 5 Then
                                 NGword_list(tmp_NGword_count).hit_count = Val(tmp2str(4))

@@ -244,7 +244,7 @@ Partial Public Class Form1
                     End If
 
                     log1write("NG設定適用処理が完了しました", 0)
-                    If silent = 0 Then
+                    If silent = 0 Or 共通変数.do_cmd = 1 Then
                         msgstr = ""
                         If cnt_cange_double > 0 Or cnt_cange_double_fail > 0 Then
                             msgstr = msgstr & "二重予約解消：" & cnt_cange_double & "件"

@@ -336,7 +336,7 @@ Partial Public Class Form1
             If i >= 0 Then
                 NGword_s0 = NGword_list(i).NGword
                 NGword_s1 = NGword_list(i).NGstation
-                NGword_s2 = NGword_list(i).NGhour
+                NGword_s3 = NGword_list(i).NGhour
                 Dim s93 As String = ""
                 If OKwordAddDay > 0 Then s93 = OKwordAddDay.ToString & "日間"
                 Dim funi As Integer = 0

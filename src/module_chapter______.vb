@@ -54,7 +54,7 @@ Module モジュール_chapter更新日時整理
                         'chapterに対応するts名
                         Try
                             ' For example, VideoPath\chapters\a.chapter maps to VideoPath\a.ts.
-                            Dim ts_path As String = f_c.Replace("\chapters\", "\").Replace(".chapter", ".ts")
+                            Dim ts_path As String = System.IO.Path.Combine(VideoPath, System.IO.Path.GetFileName(f_c)).Replace(".chapter", ".ts")
                             If Array.IndexOf(vids, ts_path) < 0 Then
                                 '移動先ディレクトリ変更が行われているかチェック
                                 Dim ts_leaf As String = System.IO.Path.GetFileName(ts_path)

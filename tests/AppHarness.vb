@@ -12,6 +12,7 @@ Public Class App
     Public Shared InputText As String = Nothing
     Private Shared ReadOnly jobs As New Concurrent.BlockingCollection(Of Action)
     Private Shared answering As Windows.Forms.Timer
+    Private Shared ReadOnly forms As New List(Of Form1)
 
     Shared Sub New()
         ' The browser the program asks for through Process.Start: a script that notes each URL.
@@ -48,6 +49,12 @@ Public Class App
     ' A fresh program folder and fresh program state: every file but the program's own is deleted,
     ' the given files are written in Shift_JIS, and the modules' fields go back to their first values.
     Public Shared Sub Reset(ByVal ParamArray files As String())
+        ' A closed Form1 may still have its timer running; stopped, it takes no work of the next test.
+        For Each f In forms
+            f.Timer1.Stop()
+            f.Dispose()
+        Next
+        forms.Clear()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next
@@ -61,8 +68,12 @@ Public Class App
             WriteFile(files(i), files(i + 1))
         Next
         For Each t In GetType(Form1).Assembly.GetTypes()
-            If t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False) AndAlso t.TypeInitializer IsNot Nothing Then
-                t.TypeInitializer.Invoke(Nothing, Nothing)
+            If t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False) Then
+                ' Fields without an initializer (word lists, reservations) go back to Nothing / 0 too.
+                For Each fi In t.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic)
+                    If Not fi.IsLiteral AndAlso Not fi.IsInitOnly Then fi.SetValue(Nothing, Nothing)
+                Next
+                If t.TypeInitializer IsNot Nothing Then t.TypeInitializer.Invoke(Nothing, Nothing)
             End If
         Next
         Dialogs.Clear()
@@ -83,8 +94,15 @@ Public Class App
     ' program shows it. Call on the UI thread.
     Public Shared Function Start(ByVal ParamArray files As String()) As Form1
         Reset(files)
+        Return Open()
+    End Function
+
+    ' Form1 created and shown as the program shows it, in the program folder as it is (the next
+    ' start of the program). Call on the UI thread.
+    Public Shared Function Open() As Form1
         StartAnswering()
         Dim f As New Form1()
+        forms.Add(f)
         f.Show()
         Pump()
         Return f

@@ -23,7 +23,7 @@ Public Class MovieTests
         Using New RatingServer(ratingPort, App.Sample("rating/ratings.tsv"))
             WithTvRock(ratingPort, Sub(ini) App.Run(Sub()
                                                         Dim f = App.Start("TVReserveList.ini", ini)
-                                                        Assert.True(App.WaitFor(Function() App.Grid(f)(0).EndsWith("|" & Rated)), App.Grid(f)(0) & " " & M_映画評価.do_movie_grid_update & " " & String.Join("#", App.Dialogs))
+                                                        Assert.True(App.WaitFor(Function() App.Grid(f)(0).EndsWith("|" & Rated)), App.Grid(f)(0))
                                                         Assert.EndsWith("|ニュース２３", App.Grid(f)(1))
                                                         f.Close()
                                                         Assert.Equal("ローマの休日" & vbTab & "4.1★★★★☆" & vbCrLf, App.ReadFile("movie_ratings.txt"))
