@@ -87,7 +87,7 @@ Partial Public Class Form1
         End If
         read_modify_log()
         F_check_cmd()
-        If do_cmd = 1 Then Exit Sub ' F_check_cmd has closed (disposed) the form; nothing below is for it
+        If IsDisposed Then Exit Sub ' closed above (first run, no ini, or command mode): nothing below is for it
         ' DataGridView.DoubleBuffered is not public, so it is set through reflection to cut
         ' flicker on redraw.
         Dim doubleBuffered As Reflection.PropertyInfo = GetType(DataGridView).GetProperty("DoubleBuffered", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)

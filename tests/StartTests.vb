@@ -22,7 +22,8 @@ Public Class StartTests
         App.Run(Sub()
                     Dim f = App.Start()
                     Assert.True(File.Exists(Path.Combine(App.Dir, "TVReserveList.ini")))
-                    Assert.Contains(App.Dialogs, Function(d) d.Contains("TVReserveList.iniを作成しました"))
+                    Assert.Equal({"TVReserveList.iniを作成しました" & vbCrLf & "TVReserveList.iniを編集し設定を行ってください"}, App.Dialogs)
+                    Assert.True(f.IsDisposed)
                 End Sub)
     End Sub
 
