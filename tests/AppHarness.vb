@@ -9,7 +9,6 @@ Public Class App
     Public Shared ReadOnly Dir As String = Path.Combine(Bin, "app")
     Public Shared ReadOnly Dialogs As New List(Of String)
     Public Shared Answer As DialogResult = DialogResult.Yes
-    Public Shared InputText As String = Nothing
     Private Shared ReadOnly jobs As New Concurrent.BlockingCollection(Of Action)
     Private Shared answering As Windows.Forms.Timer
     Private Shared ReadOnly forms As New List(Of Form1)
@@ -78,7 +77,6 @@ Public Class App
         Next
         Dialogs.Clear()
         Answer = DialogResult.Yes
-        InputText = Nothing
     End Sub
 
     Public Shared Sub WriteFile(ByVal name As String, ByVal text As String)
@@ -128,7 +126,7 @@ Public Class App
     End Function
 
     ' Answers every message box and input box the program opens: notes its text in Dialogs and
-    ' closes it with Answer (and InputText for an input box).
+    ' closes it with Answer (OK or Cancel for an input box, which keeps its text).
     Private Shared Sub StartAnswering()
         If answering IsNot Nothing Then Return
         answering = New Windows.Forms.Timer With {.Interval = 100}
@@ -139,7 +137,6 @@ Public Class App
                         Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         Dialogs.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), f.Text))
                         Dim box As TextBox = f.Controls.OfType(Of TextBox).FirstOrDefault()
-                        If box IsNot Nothing AndAlso InputText IsNot Nothing Then box.Text = InputText
                         f.DialogResult = If(box IsNot Nothing, If(Answer = DialogResult.Yes, DialogResult.OK, DialogResult.Cancel), Answer)
                     End If
                 Next
