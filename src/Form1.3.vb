@@ -12,8 +12,8 @@ Partial Public Class Form1
     Private Sub show_grid_reserve()
         Dim now_unix As Integer = time2unix(Now)
         Try
-            ' Re-entry guard: while a refresh is running, a nested call does nothing. Both normal
-            ' completion and the outer Catch put the flag back to 0.
+            ' Re-entry guard: while a refresh is running, a nested call does nothing. Normal
+            ' completion, the row-count Catch and the outer Catch put the flag back to 0.
             If show_grid_reserve_doing = 0 Then
                 show_grid_reserve_doing = 1
                 Dim tmp_msg As String = ""
@@ -55,7 +55,7 @@ Partial Public Class Form1
                                 ' Clearing the cached text of a removed row forces a full write if
                                 ' that row index is reused later.
                                 For i As Integer = 0 To 10
-                                    If i < grid_dummy.Length Then
+                                    If old <= grid_dummy.GetUpperBound(1) Then
                                         grid_dummy(i, old).text = ""
                                     End If
                                 Next
@@ -63,6 +63,8 @@ Partial Public Class Form1
                         End If
                     Catch ex As Exception
                         log1write("【エラー】DataGridViewList列数調整中にエラーが発生しました。画面更新は中断されました。" & ex.Message, 0)
+                        DataGridViewReserve.ResumeLayout(False)
+                        show_grid_reserve_doing = 0
                         Exit Sub
                     End Try
                     ' Tooltips are set only under some conditions, so they are cleared first.
@@ -133,8 +135,10 @@ Partial Public Class Form1
                     DataGridViewReserve.ResumeLayout(False)
                     DataGridViewReserve.ClearSelection()
                 Else
-                    ' With no reservations at all, the grid is emptied.
+                    ' With no reservations at all, the grid is emptied, and so is its cell cache,
+                    ' so the next list is written in full.
                     DataGridViewReserve.Rows.Clear()
+                    ReDim grid_dummy(11, 1)
                 End If
                 show_grid_reserve_doing = 0
             End If

@@ -77,7 +77,7 @@ Partial Public Class Form1
                                     reserve_mode2 = 0
                                     For tt = x - 1 To 0 Step -1
                                         If 共通変数.reserve_list(tt)._app = 共通変数.reserve_list(x)._app And 共通変数.reserve_list(tt)._channel = 共通変数.reserve_list(x)._channel _
-                                            And 共通変数.reserve_list(tt)._title = 共通変数.reserve_list(x)._title _
+                                            And 共通変数.reserve_list(tt)._title = 共通変数.reserve_list(x)._title And 共通変数.reserve_list(tt)._enable = "○" _
                                             And 共通変数.reserve_list(x).startt - 共通変数.reserve_list(tt).startt < 594000 Then
                                             reserve_mode2 = 1
                                             Exit For

@@ -60,7 +60,7 @@ Partial Public Class Form1
                                 CheckBoxRemoveMin.Checked = False
                             End If
                         Case "doNoReserveWithinMinVal"
-                            doNoReserveWithinMinVal = trim8(strs(1))
+                            doNoReserveWithinMinVal = trim8(strs(1)) : TextBoxRemoveMin.Text = doNoReserveWithinMinVal.ToString
 
                     End Select
                 End If
@@ -168,7 +168,7 @@ Partial Public Class Form1
             ' An argument starting with "-" is an option. Only the first bare argument right after
             ' an option is attached to it. Later bare arguments, and any before the first option,
             ' collect in cmd_temp.
-            If inputCommand.Substring(0, 1) = "-" Then                               '先頭に-がある場合は　コントロールとして扱う
+            If (inputCommand & " ").Substring(0, 1) = "-" Then                         '先頭に-がある場合は　コントロールとして扱う
                 cmd_num = 1
                 ReDim Preserve cmd(cmd_max)
                 ReDim Preserve cmd2(cmd_max)

@@ -319,7 +319,7 @@ Partial Public Class Form1
             End If
             pos = s.IndexOf("%", pos + 1)
         Loop
-        s = s.TrimEnd("-")
+        s = s.Substring(0, s.Length - 1)
         Return s
     End Function
 
@@ -496,6 +496,11 @@ Partial Public Class Form1
                 Dim cng As String = url & "list?i=" & yid & "&val=" & c4
                 log1write(cng & "にアクセスしました", 0)
                 c1 = get_html_by_webclient(cng, "shift_jis", "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 5.1; Trident/4.0; .NET CLR 2.0.50727; .NET CLR 3.0.04506.30; .NET CLR 3.0.04506.648)")
+                ' No answer means TvRock did not take the change: a failure, and the list is kept.
+                If c1.Length = 0 Then
+                    log1write("【エラー】予約状況変更に失敗しました。" & o_ct & " " & startt & " " & title, 0)
+                    Return 1
+                End If
 
                 ' The page returned by the change request is parsed as the new list, so the
                 ' first check needs no extra fetch.
@@ -557,9 +562,9 @@ Partial Public Class Form1
                     End If
                     count1 = count1 - 1
                 Loop
-                ' rtn becomes 1 whenever all five rounds were used, and the caller treats a
-                ' nonzero result as failure.
-                If count1 <= 0 Then
+                ' rtn becomes 1 when rows are still wrong after all five rounds, and the caller
+                ' treats a nonzero result as failure.
+                If error_rows_url IsNot Nothing Then
                     rtn = 1
                     log1write("【エラー】予約状況変更に失敗しました。" & o_ct & " " & startt & " " & title, 0)
                 End If

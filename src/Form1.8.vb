@@ -106,7 +106,7 @@ Partial Public Class Form1
                     ' Blocks the UI thread for TvRock_wait milliseconds before the browser is
                     ' opened.
                     System.Threading.Thread.Sleep(TvRock_wait)
-                    open_by_shell(url)
+                    open_by_shell(tmpurl)
                     DataGridViewReserve.CurrentCell = DataGridViewReserve(c, r)
                     Cursor.Current = Cursors.Default
                     WebBrowser_doing = 0

@@ -309,7 +309,9 @@ Partial Public Class Form1
         ' When file2line gives Nothing, no history is loaded and no count is logged.
         If s IsNot Nothing Then
             Dim c As Integer = 0
-            For i As Integer = 0 To s.Length - 1
+            ' The file lists the newest entry first. It is read from the bottom up, so the
+            ' array holds the oldest first, as write_modify_log expects.
+            For i As Integer = s.Length - 1 To 0 Step -1
                 Try
                     Dim sp() As String = Split(s(i), vbTab)
                     ' Lines with fewer than 11 tab-separated fields are skipped silently and do
@@ -338,7 +340,7 @@ Partial Public Class Form1
                         c += 1
                     End If
                 Catch ex As Exception
-                    ' One bad line stops reading the rest of the file. Entries already read are
+                    ' One bad line stops reading the lines above it. Entries already read are
                     ' kept and counted.
                     Exit For
                 End Try

@@ -152,6 +152,7 @@ Module モジュール_パターンマッチ
                         Return ret
                     End If
                 Next
+                aaarr = Array.FindAll(aaarr, Function(w) w <> "OR") '演算子のORは語として照合しない
 
             Else
                 If key_str.IndexOf("and ") = 0 Or key_str.IndexOf("AND ") = 0 Then

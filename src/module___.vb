@@ -157,7 +157,7 @@ Module M_汎用
 
                 For i = 0 To spl.Length - 1
 
-                    If System.Text.RegularExpressions.Regex.IsMatch(title, escape_seikihyougen(spl(i))) Then
+                    If spl(i).Length > 0 AndAlso System.Text.RegularExpressions.Regex.IsMatch(title, escape_seikihyougen(spl(i))) Then
                         check_keywords_in_NoReserve = 1
                         Exit For
                     End If

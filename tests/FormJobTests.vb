@@ -67,6 +67,7 @@ Public Class FormJobTests
                     f.CheckBoxEscape.Checked = True
                     f.CheckBoxDoDoubleNoReserve.Checked = False
                     f.ComboBoxNGdateAdd.Text = "100"
+                    f.TextBoxRemoveMin.Text = "30"
                     f.Close()
                     ' a.chapter goes into chapters\ beside a.ts, b.chapter to the chapters\ of the folder of b.ts, c.chapter has no .ts.
                     Assert.Equal({"a.ts", "chapters/a.chapter", "sub/b.ts", "sub/chapters/b.chapter"},
@@ -75,6 +76,7 @@ Public Class FormJobTests
                     Assert.True(f.CheckBoxEscape.Checked)
                     Assert.False(f.CheckBoxDoDoubleNoReserve.Checked)
                     Assert.Equal("100", f.ComboBoxNGdateAdd.Text)
+                    Assert.Equal("30", f.TextBoxRemoveMin.Text)
                 End Sub)
     End Sub
 

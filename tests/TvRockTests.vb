@@ -21,7 +21,7 @@ Public Class TvRockTests
     <Fact>
     Public Sub A_list_is_parsed_into_columns_and_colours()
         WithSample(Sub(data, url)
-                       Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
+                       Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list", "form_status.txt", "pickup_words=ロボット," & vbCrLf)
                        Dim g As String() = App.Grid(f)
                        Assert.Equal(10, g.Length)
                        Assert.Matches("^8\|×\|TVPC\|PT3-S1\|追\|一\|録\|★\|\d+月\d+日\(.\) 23:00～23:30\|ＢＳ１１イレブン\|ロボット大戦　第３話$", g(7))
@@ -32,6 +32,9 @@ Public Class TvRockTests
                        Dim cells = f.DataGridViewReserve.Rows
                        Assert.Equal(Col(共通変数.BackColor_Recording), cells(0).Cells(1).Style.BackColor)
                        Assert.Equal(Col(共通変数.BackColor_NoReserve), cells(3).Cells(1).Style.BackColor)
+                       ' a disabled row is marked when its title holds a pickup word; the empty entry after the comma marks none
+                       Assert.Equal(Col(共通変数.ForeColor_CheckInNoReserve), cells(7).Cells(10).Style.ForeColor)
+                       Assert.NotEqual(Col(共通変数.ForeColor_CheckInNoReserve), cells(3).Cells(10).Style.ForeColor)
                        Assert.EndsWith("|小さな村の物語", g(5))
                        Assert.Equal(Col(共通変数.ForeColor_Double), cells(5).Cells(10).Style.ForeColor)
                        Assert.Equal(Col(共通変数.BackColor_Double), cells(5).Cells(10).Style.BackColor)
@@ -48,6 +51,24 @@ Public Class TvRockTests
                        Assert.StartsWith("6|×|", App.Grid(f)(5))
                        Assert.Contains("予約状況を変更しました。○→×", M_汎用.log1)
                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub B2_column_1_click_with_TvRock_gone_fails_and_keeps_the_list()
+        Dim data As String = Path.GetTempFileName()
+        File.Copy(App.Sample("tvrock/reserves.tsv"), data, True)
+        Dim port As Integer = App.FreePort()
+        Dim server As New TvRockServer(port, data)
+        App.Run(Sub()
+                    Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=http://127.0.0.1:" & port & "/USER/list")
+                    Dim g As String() = App.Grid(f)
+                    server.Dispose()
+                    App.Click(f, 1, 5)
+                    Assert.Contains("【エラー】予約状況変更に失敗しました。○→×", M_汎用.log1)
+                    Assert.DoesNotContain("予約状況を変更しました", M_汎用.log1)
+                    Assert.Equal(g, App.Grid(f))
+                End Sub)
+        File.Delete(data)
     End Sub
 
     <Fact>
@@ -68,7 +89,7 @@ Public Class TvRockTests
                        Assert.True(App.WaitFor(Function() App.BrowserRequests().Length = 1))
                        f.ButtonTvRockProgram.PerformClick()
                        Assert.True(App.WaitFor(Function() App.BrowserRequests().Length = 2))
-                       Assert.Equal({url & "kwl", url}, App.BrowserRequests())
+                       Assert.Equal({url & "kwl?i=1", url}, App.BrowserRequests())
                    End Sub)
     End Sub
 
@@ -79,6 +100,27 @@ Public Class TvRockTests
                        Assert.Equal({"1", "2"}, App.Grid(f).Select(Function(r) r.Split("|"c)(0)))
                    End Sub, "101" & vbTab & "○" & vbTab & "PC" & vbTab & "T1" & vbTab & "追" & vbTab & "一" & vbTab & "録" & vbTab & "1 21:00" & vbTab & "1 22:00" & vbTab & "日テレ１" & vbTab & "A" & vbLf &
                              "102" & vbTab & "○" & vbTab & "PC" & vbTab & "T1" & vbTab & "追" & vbTab & "一" & vbTab & "録" & vbTab & "2 21:00" & vbTab & "2 22:00" & vbTab & "日テレ１" & vbTab & "B" & vbLf)
+    End Sub
+
+    <Fact>
+    Public Sub F_refresh_follows_the_list_as_it_shrinks_empties_and_comes_back()
+        WithSample(Sub(data, url)
+                       Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
+                       Dim full As String() = File.ReadAllLines(data), g As String() = App.Grid(f)
+                       Dim refresh = Sub(keep As Func(Of String, Boolean))
+                                         File.WriteAllLines(data, full.Where(keep))
+                                         f.ButtonRefresh.PerformClick()
+                                     End Sub
+                       ' three reservations gone at once: each row still shows the reservation a click on it switches
+                       refresh(Function(l) Not {"101", "102", "103"}.Contains(l.Split(vbTab)(0)))
+                       Assert.Equal(7, App.Grid(f).Length)
+                       Assert.Equal(共通変数.reserve_list.Select(Function(r) r._title), App.Grid(f).Select(Function(l) l.Split("|"c)(10)))
+                       ' no reservation at all, as when TvRock does not answer, then all of them back
+                       refresh(Function(l) Not IsNumeric(l.Split(vbTab)(0)))
+                       Assert.Empty(App.Grid(f))
+                       refresh(Function(l) True)
+                       Assert.Equal(g, App.Grid(f))
+                   End Sub)
     End Sub
 
 End Class
