@@ -1,4 +1,4 @@
-' J10 the search box over the reservation grid (its own code in Form1.9.vb): typing selects the
+' J10 the search box over the reservation grid (its own code in Form1.TitleSearch.vb): typing selects the
 ' matches, F3 / Shift+F3 walk them, leaving the box records rireki.txt and the drop-down lists it.
 Public Class SearchTests
 
