@@ -369,7 +369,6 @@ Partial Public Class Form1
         Try
             Dim str1 As String = reserve_list(rowindex)._title
             startt = reserve_list(rowindex).startt
-            'A3
             Dim str3 As String = reserve_list(rowindex)._title
             log1write(reserve_list(rowindex)._title & "の予約を変更します。変更前=" & reserve_list(rowindex)._enable, 0)
             If silent = 0 Then Windows.Forms.Cursor.Current = Cursors.WaitCursor
@@ -467,7 +466,7 @@ Partial Public Class Form1
 
         Dim yid As String = reserve_list(rowindex).yid
         If url.Length > 0 AndAlso yid.Length > 2 Then
-            'A2．予約状態を"○"から"×"へ、"×"から"○"へ変更します。
+            '予約状態を"○"から"×"へ、"×"から"○"へ変更します。
             Dim spReserve3_all_before As spReserve3structure() = Nothing
             Dim ccount As Integer = 0
             For i = 0 To reserve_list.Length - 1

@@ -1,4 +1,4 @@
-' EDCB reservations (J4, J5) through Form1, the CtrlCmdCLI.dll replacement and the EDCB stand-in
+' EDCB reservations, listed and switched, through Form1, the CtrlCmdCLI.dll replacement and the EDCB stand-in
 ' (stubs/edcb/reserves.tsv, fixed port 4510), station names from stubs/ch2.
 Public Class EdcbTests
 

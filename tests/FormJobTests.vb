@@ -1,5 +1,6 @@
-' Form1 jobs J12 (with the J5 NG-row selection), J16, J17 and J18 (コピー, Run_App), through the
-' program's own handlers; J12 with the TvRock stand-in on a copy of data.
+' Form1 jobs through the program's own handlers: a click on an NG row (and switching it on) selects
+' its NG word, with the TvRock stand-in on a copy of data; the daily backup; what closing saves; the
+' small buttons (コピー, Run_App).
 Public Class FormJobTests
 
     ' Runs body with the TvRock stand-in serving a copy of the sample (or of the given data); gives
@@ -15,7 +16,7 @@ Public Class FormJobTests
     End Sub
 
     <Fact>
-    Public Sub J12_column_0_click_on_an_NG_row_selects_its_NG_word_and_so_does_switching_it_on()
+    Public Sub Column_0_click_on_an_NG_row_selects_its_NG_word_and_so_does_switching_it_on()
         Dim startt As Integer = time2unix(Today.AddDays(1).AddHours(19))
         WithTvRock(Sub(ini)
                        Dim f = App.Start("TVReserveList.ini", ini,
@@ -25,7 +26,7 @@ Public Class FormJobTests
                        g.CurrentCell = g(0, 2)
                        App.Click(f, 0, 0)
                        Assert.True(App.WaitFor(Function() g.CurrentCell.RowIndex = 1, 3000))
-                       ' J5: switching the row on offers the OK word and selects the NG word (one with an hour) again.
+                       ' Switching the row on offers the OK word and selects the NG word (one with an hour) again.
                        g.CurrentCell = g(0, 2)
                        App.Click(f, 1, 0)
                        Assert.Contains(App.Dialogs, Function(d) d.StartsWith("この番組はNGワード「クイズ」にヒットしています"))
@@ -35,7 +36,7 @@ Public Class FormJobTests
     End Sub
 
     <Fact>
-    Public Sub J16_start_backs_up_the_word_lists_and_deletes_backups_older_than_30_days()
+    Public Sub Start_backs_up_the_word_lists_and_deletes_backups_older_than_30_days()
         App.Run(Sub()
                     Dim f = App.Start("TVReserveList.ini", "", "NGword.txt", "通販" & vbTab & vbTab & vbTab & "0" & vbCrLf, "OKword.txt", "ニュース" & vbTab & "0" & vbCrLf)
                     Dim day As String = Now.ToString("yyMMdd")
@@ -55,7 +56,7 @@ Public Class FormJobTests
     End Sub
 
     <Fact>
-    Public Sub J17_close_saves_the_options_for_the_next_start_and_tidies_the_chapter_files()
+    Public Sub Close_saves_the_options_for_the_next_start_and_tidies_the_chapter_files()
         App.Run(Sub()
                     Dim v As String = Path.Combine(App.Dir, "video")
                     Dim f = App.Start("TVReserveList.ini", "VideoPath=" & v)
@@ -81,7 +82,7 @@ Public Class FormJobTests
     End Sub
 
     <Fact>
-    Public Sub J18_Run_App_is_started_at_start_and_the_copy_button_puts_the_log_on_the_clipboard()
+    Public Sub Run_App_is_started_at_start_and_the_copy_button_puts_the_log_on_the_clipboard()
         Dim script As String = Path.Combine(Path.GetTempPath(), "tvrl_run_app.sh")
         File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$@"" > """ & Path.Combine(App.Dir, "ran.txt") & """" & vbLf)
         Process.Start("chmod", "+x " & script).WaitForExit()

@@ -1,4 +1,4 @@
-' J8 / J9 NG and OK word grids through Form1: a word typed in row 0, the lists saved on close
+' NG and OK word grids through Form1: a word typed in row 0, the lists saved on close
 ' (tab-separated Shift_JIS), expired rows dropped and dates kept at load, bad date text logged.
 Public Class GridTests
 
@@ -10,7 +10,7 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub J8_NG_word_typed_in_row_0_is_saved_and_expired_rows_are_dropped()
+    Public Sub NG_word_typed_in_row_0_is_saved_and_expired_rows_are_dropped()
         App.Run(Sub()
                     Dim f = App.Start("TVReserveList.ini", "",
                                       "NGword.txt", "古い" & vbTab & vbTab & vbTab & Past & vbCrLf & "残る" & vbTab & vbTab & vbTab & "2030/12/31" & vbCrLf)
@@ -33,7 +33,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J9_OK_word_typed_in_row_0_is_saved_and_expired_rows_are_dropped()
+    Public Sub OK_word_typed_in_row_0_is_saved_and_expired_rows_are_dropped()
         App.Run(Sub()
                     Dim f = App.Start("TVReserveList.ini", "",
                                       "OKword.txt", "古い" & vbTab & Past & vbCrLf & "残る" & vbTab & "2030/12/31" & vbCrLf)

@@ -1,4 +1,4 @@
-' J14 mail: the test-mail button through sendMail to a real SMTP server (Debian's aiosmtpd, Maildir).
+' Mail: the test-mail button through sendMail to a real SMTP server (Debian's aiosmtpd, Maildir).
 Public Class MailTests
 
     Private Const MailIni As String = "mail_smtpHost=127.0.0.1" & vbCrLf & "mail_sendTo=me@example.com" & vbCrLf &

@@ -1,4 +1,4 @@
-' Movie ratings (J15) through Form1, the TvRock stand-in and the rating-site stand-in
+' Movie ratings through Form1, the TvRock stand-in and the rating-site stand-in
 ' (stubs/rating/ratings.tsv).
 Public Class MovieTests
 

@@ -1,4 +1,4 @@
-' J6 (ButtonDoNGwork) and J7 (-invisible): NG settings applied to the TvRock stand-in's reservations,
+' ButtonDoNGwork and -invisible: NG settings applied to the TvRock stand-in's reservations,
 ' with data holding no enabled clash (a clash makes every toggle count as failed, as meant).
 Public Class NgApplyTests
 
@@ -45,7 +45,7 @@ Public Class NgApplyTests
     End Sub
 
     <Fact>
-    Public Sub J6_button_applies_the_NG_settings_after_Yes()
+    Public Sub Button_applies_the_NG_settings_after_Yes()
         WithData(Sub(data, url)
                      Dim f = App.Start(Files(url))
                      f.CheckBoxRemoveMin.Checked = True
@@ -58,7 +58,7 @@ Public Class NgApplyTests
     End Sub
 
     <Fact>
-    Public Sub J7_invisible_applies_them_silently_saves_and_ends()
+    Public Sub Invisible_applies_the_NG_settings_silently_saves_and_ends()
         WithData(Sub(data, url)
                      App.Reset(Files(url, "form_status.txt", "doNoReserveWithinMinChk=1" & vbCrLf & "doNoReserveWithinMinVal=5" & vbCrLf))
                      Dim psi As New Diagnostics.ProcessStartInfo("mono", "TVReserveList.exe -invisible") With {

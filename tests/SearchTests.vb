@@ -1,9 +1,9 @@
-' J10 the search box over the reservation grid (its own code in Form1.TitleSearch.vb): typing selects the
+' The search box over the reservation grid (its own code in Form1.TitleSearch.vb): typing selects the
 ' matches, F3 / Shift+F3 walk them, leaving the box records rireki.txt and the drop-down lists it.
 Public Class SearchTests
 
     <Fact>
-    Public Sub J10_title_box_selects_walks_and_records_its_history()
+    Public Sub Title_box_selects_walks_and_records_its_history()
         FormJobTests.WithTvRock(Sub(ini)
                                     Dim f = App.Start("TVReserveList.ini", ini, "rireki.txt", "3" & vbTab & "ロボット" & vbCrLf)
                                     Dim g = f.DataGridViewReserve

@@ -1,4 +1,4 @@
-' J1 start and J18 help: the program as Form1_Load and Form1_Shown bring it up.
+' Start and the help button: the program as Form1_Load and Form1_Shown bring it up.
 Public Class StartTests
 
     <Fact>

@@ -1,4 +1,4 @@
-' TvRock jobs (J2, J5, J11, J13, J18) through Form1 and the TvRock stand-in, with a copy of the
+' TvRock jobs through Form1 and the TvRock stand-in, with a copy of the
 ' sample data (stubs/tvrock/reserves.tsv).
 Public Class TvRockTests
 
@@ -19,7 +19,7 @@ Public Class TvRockTests
     End Function
 
     <Fact>
-    Public Sub A_list_is_parsed_into_columns_and_colours()
+    Public Sub List_is_parsed_into_columns_and_colours()
         WithSample(Sub(data, url)
                        Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list", "form_status.txt", "pickup_words=ロボット," & vbCrLf)
                        Dim g As String() = App.Grid(f)
@@ -42,7 +42,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub B_column_1_click_switches_the_reservation()
+    Public Sub Column_1_click_switches_the_reservation()
         WithSample(Sub(data, url)
                        Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
                        ' The clash row: switched off, it clashes no more, so the check after the change passes.
@@ -54,7 +54,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub B2_column_1_click_with_TvRock_gone_fails_and_keeps_the_list()
+    Public Sub Column_1_click_with_TvRock_gone_fails_and_keeps_the_list()
         Dim data As String = Path.GetTempFileName()
         File.Copy(App.Sample("tvrock/reserves.tsv"), data, True)
         Dim port As Integer = App.FreePort()
@@ -72,7 +72,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub C_keyword_check_at_start_lists_the_disabled_keyword_reservation_once()
+    Public Sub Keyword_check_at_start_lists_the_disabled_keyword_reservation_once()
         WithSample(Sub(data, url)
                        App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list", "form_status.txt", "TvRock_keyword_reserve_check=1" & vbCrLf)
                        Assert.Equal({"8 - " & Today.AddDays(2).AddHours(23).ToString("M/dd H:mm") & " 【ＢＳ１１イレブン】 ロボット大戦　第３話" & vbCrLf & "の予約が無効になっています"}, App.Dialogs)
@@ -80,7 +80,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub D_column_7_click_shows_the_search_keywords_and_the_browser_opens_the_pages()
+    Public Sub Column_7_click_shows_the_search_keywords_and_the_browser_opens_the_pages()
         WithSample(Sub(data, url)
                        Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
                        App.Click(f, 7, 7)
@@ -94,7 +94,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub E_last_row_of_a_two_row_list_is_numbered_2()
+    Public Sub Last_row_of_a_two_row_list_is_numbered_2()
         WithSample(Sub(data, url)
                        Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
                        Assert.Equal({"1", "2"}, App.Grid(f).Select(Function(r) r.Split("|"c)(0)))
@@ -103,7 +103,7 @@ Public Class TvRockTests
     End Sub
 
     <Fact>
-    Public Sub F_refresh_follows_the_list_as_it_shrinks_empties_and_comes_back()
+    Public Sub Refresh_follows_the_list_as_it_shrinks_empties_and_comes_back()
         WithSample(Sub(data, url)
                        Dim f = App.Start("TVReserveList.ini", "TvRock_list_URL=" & url & "list")
                        Dim full As String() = File.ReadAllLines(data), g As String() = App.Grid(f)

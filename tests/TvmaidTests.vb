@@ -1,4 +1,5 @@
-' Tvmaid reservations (J3, J5, J11) through Form1 against the Tvmaid stand-in (stubs/tvmaid/seed.sql).
+' Tvmaid reservations, listed, switched and their auto-record rule shown, through Form1 against the
+' Tvmaid stand-in (stubs/tvmaid/seed.sql).
 Public Class TvmaidTests
 
     Private Shared Function Ini(ByVal port As Integer) As String
