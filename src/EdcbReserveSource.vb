@@ -74,7 +74,7 @@ Module EdcbReserveSource
                             r(rn)._n_yid = data.ReserveID.ToString
 
                             ' Mode 5 is shown as disabled (×). Every other mode counts as enabled.
-                            If data.RecSetting.RecMode.ToString = 5 Then
+                            If data.RecSetting.RecMode = 5 Then
                                 r(rn)._enable = "×"
                             Else
                                 r(rn)._enable = "○"

@@ -9,7 +9,7 @@ Partial Public Class Form1
         Dim tmpstr As String
 
         'backupフォルダー
-        If folder_exist(CStr("backup")) <= 0 Then
+        If folder_exist("backup") <= 0 Then
             MkDir("backup")
         End If
 
@@ -285,11 +285,11 @@ Partial Public Class Form1
         Dim ykstring As String = ""
         Select Case a
             Case 1
-                ykstring = (Trim(ComboBoxSearchOK.Text.ToString()))
+                ykstring = Trim(ComboBoxSearchOK.Text)
             Case 2
-                ykstring = (Trim(ComboBoxSearchNG.Text.ToString()))
+                ykstring = Trim(ComboBoxSearchNG.Text)
             Case 3
-                ykstring = (Trim(ComboBoxSearchTitle.Text.ToString()))
+                ykstring = Trim(ComboBoxSearchTitle.Text)
         End Select
         ' Blank text is never recorded.
         If ykstring.Length <= 0 Then
@@ -508,18 +508,18 @@ Partial Public Class Form1
 
     Private Sub ComboBoxSearchOK_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchOK.TextChanged
         If ComboboxSearch_NoRefresh = 0 Then
-            Dim tmpstr As String = ComboBoxSearchOK.Text.ToString
+            Dim tmpstr As String = ComboBoxSearchOK.Text
             ' While a DataSource is being bound, the box can briefly show the row type name as its
             ' text. That value and an unchanged text are ignored, so no search runs for them.
             If tmpstr <> OKSearch_str And tmpstr <> "System.Data.DataRowView" Then
-                OKSearch_str = (ComboBoxSearchOK.Text.ToString())
-                Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), 0)
+                OKSearch_str = ComboBoxSearchOK.Text
+                Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, 0)
             End If
         End If
     End Sub
 
     Private Sub ComboBoxSearchOK_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchOK.Enter
-        Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), 0)
+        Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, 0)
     End Sub
     Private Sub ComboBoxSearchOK_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchOK.Leave
         F_write_rireki(1)
@@ -530,11 +530,11 @@ Partial Public Class Form1
     End Sub
     Private Sub ComboBoxSearchOK_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ComboBoxSearchOK.KeyDown
         If e.Control And e.KeyCode = Keys.F Then
-            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), 0)
+            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, 0)
         ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), -1)
+            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, -1)
         ElseIf e.KeyCode = Keys.F3 Then
-            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), 1)
+            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, 1)
         End If
     End Sub
 
@@ -544,9 +544,9 @@ Partial Public Class Form1
         If e.Control And e.KeyCode = Keys.F Then
             ComboBoxSearchOK.Focus()
         ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), -1)
+            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, -1)
         ElseIf e.KeyCode = Keys.F3 Then
-            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text.ToString(), 1)
+            Grid_shortcut_OKSearch(ComboBoxSearchOK.Text, 1)
         End If
     End Sub
 
@@ -686,16 +686,16 @@ Partial Public Class Form1
 
     Private Sub ComboBoxSearchNG_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchNG.TextChanged
         If ComboboxSearch_NoRefresh = 0 Then
-            Dim tmpstr As String = ComboBoxSearchNG.Text.ToString
+            Dim tmpstr As String = ComboBoxSearchNG.Text
             If tmpstr <> NGSearch_str And tmpstr <> "System.Data.DataRowView" Then
-                NGSearch_str = (ComboBoxSearchNG.Text.ToString())
-                Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), 0)
+                NGSearch_str = ComboBoxSearchNG.Text
+                Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, 0)
             End If
         End If
     End Sub
 
     Private Sub ComboBoxSearchNG_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchNG.Enter
-        Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), 0)
+        Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, 0)
     End Sub
     Private Sub ComboBoxSearchNG_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSearchNG.Leave
         F_write_rireki(2)
@@ -705,11 +705,11 @@ Partial Public Class Form1
     End Sub
     Private Sub ComboBoxSearchNG_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ComboBoxSearchNG.KeyDown
         If e.Control And e.KeyCode = Keys.F Then
-            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), 0)
+            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, 0)
         ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), -1)
+            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, -1)
         ElseIf e.KeyCode = Keys.F3 Then
-            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), 1)
+            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, 1)
         End If
     End Sub
 
@@ -717,9 +717,9 @@ Partial Public Class Form1
         If e.Control And e.KeyCode = Keys.F Then
             ComboBoxSearchNG.Focus()
         ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), -1)
+            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, -1)
         ElseIf e.KeyCode = Keys.F3 Then
-            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text.ToString(), 1)
+            Grid_shortcut_NGSearch(ComboBoxSearchNG.Text, 1)
         End If
     End Sub
 

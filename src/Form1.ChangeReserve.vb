@@ -24,7 +24,7 @@ Partial Public Class Form1
     End Function
 
     Private Sub TextBoxPickup_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxPickup.TextChanged
-        pickup_words = TextBoxPickup.Text.ToString.Trim
+        pickup_words = TextBoxPickup.Text.Trim
     End Sub
 
     Private Sub DataGridViewReserve_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewReserve.CellMouseClick
@@ -61,12 +61,12 @@ Partial Public Class Form1
                                 End If
                             End If
                             Dim txt As String = get_html_by_webclient(url & reserve_list(i).kensaku_link, "shift_jis", "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 5.1; Trident/4.0; .NET CLR 2.0.50727; .NET CLR 3.0.04506.30; .NET CLR 3.0.04506.648)")
-                            kword = CStr(Instr_pickup(txt, "タイトルキーワード</td>", "</td>", 0, Integer.MaxValue))
+                            kword = Instr_pickup(txt, "タイトルキーワード</td>", "</td>", 0, Integer.MaxValue)
                             ' The non-greedy pattern removes each tag separately, leaving the
                             ' text between tags.
                             kword = Regex.Replace(kword, "<.*?>", "")
 
-                            Dim kword2 As String = CStr(Instr_pickup(txt, "詳細キーワード</td>", "</td>", 0, Integer.MaxValue))
+                            Dim kword2 As String = Instr_pickup(txt, "詳細キーワード</td>", "</td>", 0, Integer.MaxValue)
                             kword2 = Regex.Replace(kword2, "<.*?>", "")
 
                             ' Identical keywords are shown only once.
@@ -234,7 +234,7 @@ Partial Public Class Form1
         Dim rtn As String = ""
 
         Dim s As String = get_html_by_webclient(url, "shift_jis", "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 5.1; Trident/4.0; .NET CLR 2.0.50727; .NET CLR 3.0.04506.30; .NET CLR 3.0.04506.648)")
-        s = CStr(Instr_pickup(s, "<form", "</form", 0, Integer.MaxValue))
+        s = Instr_pickup(s, "<form", "</form", 0, Integer.MaxValue)
         If s.Length > 0 Then
             rtn = "editkw=%81%40%83L%81%5B%83%8F%81%5B%83h%95%D2%8FW%81%40&"  '?editkw=　キーワード編集　&
 
@@ -245,12 +245,12 @@ Partial Public Class Form1
             ' exists, j becomes -1 and the loop ends.
             Do While j > 0 And k > j
                 Dim s1, s2, s3, s4 As String
-                s1 = CStr(Instr_pickup(s, " type=" & Chr(34), Chr(34), j, k)) 'Chr(34)="
-                s2 = CStr(Instr_pickup(s, " name=" & Chr(34), Chr(34), j, k))
-                s3 = CStr(Instr_pickup(s, " value=" & Chr(34), Chr(34), j, k))
+                s1 = Instr_pickup(s, " type=" & Chr(34), Chr(34), j, k) 'Chr(34)="
+                s2 = Instr_pickup(s, " name=" & Chr(34), Chr(34), j, k)
+                s3 = Instr_pickup(s, " value=" & Chr(34), Chr(34), j, k)
                 ' For " checked" the text between " che" and "ked" is "c", which marks a
                 ' checked box. Unchecked boxes are left out.
-                s4 = CStr(Instr_pickup(s, " che", "ked", j, k))
+                s4 = Instr_pickup(s, " che", "ked", j, k)
                 If s1 = "text" OrElse s1 = "hidden" Then
                     ' Only these four fields are percent-encoded in shift_jis with uppercase
                     ' escapes. Other values are copied as they stand.
@@ -276,7 +276,7 @@ Partial Public Class Form1
             pos1 = s.IndexOf("</select", pos0 + 1)
             Do While pos0 > 0 And pos1 > pos0
                 Dim sl As String
-                sl = CStr(Instr_pickup(s, "name=" & Chr(34), Chr(34), pos0, pos1)) 'Chr(34)="
+                sl = Instr_pickup(s, "name=" & Chr(34), Chr(34), pos0, pos1) 'Chr(34)="
                 Dim pos2 As Integer = s.IndexOf(" selected", pos0)
                 ' Every " selected" inside the current select adds one pair, taking the
                 ' nearest " value=" before it. A value found before the "<select" is ignored.
@@ -284,7 +284,7 @@ Partial Public Class Form1
                     Dim pos3 As Integer = s.LastIndexOf(" value=", pos2)
                     If pos3 > pos0 Then 'valueがないときは-1
                         Dim value As String
-                        value = CStr(Instr_pickup(s, " value=" & Chr(34), Chr(34), pos3, Integer.MaxValue)) 'Chr(34)="
+                        value = Instr_pickup(s, " value=" & Chr(34), Chr(34), pos3, Integer.MaxValue) 'Chr(34)="
                         rtn = rtn & sl & "=" & value & "&"
                     End If
                     pos2 = s.IndexOf(" selected", pos2 + 1)
@@ -387,7 +387,7 @@ Partial Public Class Form1
                         ElseIf reserve_list(rowindex)._enable = "×" Then
                             n_cng = "2"
                         End If
-                        Dim c6 As String = CStr(Tvmaid_change_reserve(reserve_list(rowindex)._n_yid, reserve_list(rowindex)._n_tvmaid_status))
+                        Dim c6 As String = Tvmaid_change_reserve(reserve_list(rowindex)._n_yid, reserve_list(rowindex)._n_tvmaid_status)
                         If c6.Length > 0 Then
                             reserve_list = get_TvRock_reserve_all(c1)
                             show_grid_reserve()
@@ -526,7 +526,7 @@ Partial Public Class Form1
 
                         ' The yid lies between "i=" and "&val" of the request built by
                         ' check_incorrect_rows_TvRock.
-                        Dim s3 As String = CStr(Instr_pickup(error_rows_url(i), "i=", "&val", 0, Integer.MaxValue))
+                        Dim s3 As String = Instr_pickup(error_rows_url(i), "i=", "&val", 0, Integer.MaxValue)
                         For j = 0 To reserve_list.Length - 1
                             If reserve_list(j).yid = s3 Then
                                 log1write("　　予期せぬ予約状況変化です。" & reserve_list(j)._enable & " " & unix2time(reserve_list(j).startt).ToString & " " & reserve_list(j)._title, 0)

@@ -621,7 +621,7 @@ Partial Public Class Form1
                     Dim jkstr As String
                     Dim y As Integer
                     Dim tstr As String
-                    jkstr = (Me.DataGridViewReserve.Rows(x).Cells(10).Value & "").ToString
+                    jkstr = Me.DataGridViewReserve.Rows(x).Cells(10).Value & ""
                     If jkstr.IndexOf("映画") >= 0 Or jkstr.IndexOf("シネマ") >= 0 Or jkstr.IndexOf("ロード") >= 0 Or jkstr.IndexOf("劇場") >= 0 Then
                         For y = 0 To movie_ratings.Length - 1
                             If movie_ratings(y).rating_str.Length > 0 Then

@@ -260,11 +260,11 @@ Partial Public Class Form1
                             ' stats counts the path and URL keys read here. A repeated key counts
                             ' again, and the total is the return value.
                             Case "TvRock_list_URL" : TvRock_list_URL = datas(1) : stats = stats + 1
-                            Case "NGword_file" : NGword_file = datas(1).ToString : stats = stats + 1
-                            Case "OKword_file" : OKword_file = datas(1).ToString : stats = stats + 1
-                            Case "Run_App" : Run_App = datas(1).ToString : stats = stats + 1
-                            Case "Run_App_ex" : Run_App_ex = datas(1).ToString : stats = stats + 1
-                            Case "VideoPath" : VideoPath = datas(1).ToString : stats = stats + 1
+                            Case "NGword_file" : NGword_file = datas(1) : stats = stats + 1
+                            Case "OKword_file" : OKword_file = datas(1) : stats = stats + 1
+                            Case "Run_App" : Run_App = datas(1) : stats = stats + 1
+                            Case "Run_App_ex" : Run_App_ex = datas(1) : stats = stats + 1
+                            Case "VideoPath" : VideoPath = datas(1) : stats = stats + 1
                             Case "mail_username" : mail_username = datas(1) : log1write("mail_username=" & mail_username, 0)
                             Case "mail_password"
                                 ' Only values longer than five characters that start with the

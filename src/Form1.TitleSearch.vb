@@ -145,18 +145,18 @@ Partial Public Class Form1
 
 	Private Sub ComboBoxSearchTitle_TextChanged(sender As Object, e As EventArgs) Handles ComboBoxSearchTitle.TextChanged
 		If ComboboxSearch_NoRefresh = 0 Then
-			Dim s As String = ComboBoxSearchTitle.Text.ToString
+			Dim s As String = ComboBoxSearchTitle.Text
 			' This text appears when a bound list item is shown through its type name, so it is
 			' not searched.
 			If (s <> TitleSearch_str) And (s <> "System.Data.DataRowView") Then
-				TitleSearch_str = ComboBoxSearchTitle.Text.ToString
-				Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, 0)
+				TitleSearch_str = ComboBoxSearchTitle.Text
+				Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, 0)
 			End If
 		End If
 	End Sub
 
 	Private Sub ComboBoxSearchTitle_Enter(sender As Object, e As EventArgs) Handles ComboBoxSearchTitle.Enter
-		Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, 0)
+		Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, 0)
 	End Sub
 
 	Private Sub ComboBoxSearchTitle_Leave(sender As Object, e As EventArgs) Handles ComboBoxSearchTitle.Leave
@@ -168,11 +168,11 @@ Partial Public Class Form1
 
 	Private Sub ComboBoxSearchTitle_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles ComboBoxSearchTitle.KeyDown
 		If e.Control And e.KeyCode = Keys.F Then
-			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, 0)
+			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, 0)
 		ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, -1)
+			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, -1)
 		ElseIf e.KeyCode = Keys.F3 Then
-			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, 1)
+			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, 1)
 		End If
 	End Sub
 
@@ -180,9 +180,9 @@ Partial Public Class Form1
 		If e.Control And e.KeyCode = Keys.F Then
 			ComboBoxSearchTitle.Focus()
 		ElseIf e.Shift And e.KeyCode = Keys.F3 Then
-			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, -1)
+			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, -1)
 		ElseIf e.KeyCode = Keys.F3 Then
-			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text.ToString, 1)
+			Grid_shortcut_TitleSearch(ComboBoxSearchTitle.Text, 1)
 		End If
 	End Sub
 
@@ -249,7 +249,7 @@ Partial Public Class Form1
 
 	Private Sub TextBoxRemoveMin_TextChanged(sender As Object, e As EventArgs) Handles TextBoxRemoveMin.TextChanged
 		' Val reads the leading digits and gives 0 for non-numeric text. "15abc" becomes 15.
-		doNoReserveWithinMinVal = CInt(Val(TextBoxRemoveMin.Text.ToString))
+		doNoReserveWithinMinVal = CInt(Val(TextBoxRemoveMin.Text))
 	End Sub
 
 	<System.Diagnostics.DebuggerNonUserCode()> _

@@ -446,7 +446,7 @@ Partial Public Class Form1
         End Try
     End Sub
     Private Sub ComboBoxOKdateAdd_TextChanged(sender As Object, e As EventArgs) Handles ComboBoxOKdateAdd.TextChanged
-        Dim ins_ As String = ComboBoxOKdateAdd.Text.ToString
+        Dim ins_ As String = ComboBoxOKdateAdd.Text
         ' Only positive numeric text replaces OKwordAddDay. Anything else keeps the previous
         ' value.
         If IsNumeric(ins_) = True Then
@@ -539,7 +539,7 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub ComboBoxNGdateAdd_TextChanged(sender As Object, e As EventArgs) Handles ComboBoxNGdateAdd.TextChanged
-        Dim ins_ As String = ComboBoxNGdateAdd.Text.ToString
+        Dim ins_ As String = ComboBoxNGdateAdd.Text
         ' Only positive numeric text replaces NGwordAddDay. Anything else keeps the previous
         ' value.
         If IsNumeric(ins_) = True Then

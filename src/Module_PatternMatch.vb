@@ -81,7 +81,7 @@ Module モジュール_パターンマッチ
             End If
         End If
 
-        If Trim(key_str.Length) > 0 Then
+        If key_str.Length > 0 Then
             ret = M_is_match_and_or(title, Trim(key_str))
         Else
             ' With nothing before NOT the positive part counts as matched, so "NOT x" keeps every
