@@ -22,7 +22,6 @@ Module EdcbReserveSource
                 '予約チェック（クイック予約）
                 arrs = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
                 arrs = host2ip(arrs)
-                j = 0
                 ' The port is fixed at 4510 whatever port the URL carries, so the Val(j) > 0 check
                 ' always passes.
                 j = 4510

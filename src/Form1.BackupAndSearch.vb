@@ -5,7 +5,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Sub backup_NGandOK()
-        Dim i As Integer
         Dim tmpstr As String
 
         'backupフォルダー
@@ -102,7 +101,6 @@ Partial Public Class Form1
                         End If
                     End If
                     Dim tmpurl As String = url & reserve_list(r).kensaku_link
-                    url = url & "kwl"
                     ' Blocks the UI thread for TvRock_wait milliseconds before the browser is
                     ' opened.
                     System.Threading.Thread.Sleep(TvRock_wait)

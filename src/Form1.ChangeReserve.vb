@@ -213,11 +213,7 @@ Partial Public Class Form1
             title = tag  'tag = "[station]放送局"と[station]が付く
         End If
 
-        Dim s2, s3 As String
-        s3 = "Google検索"
-        s2 = tag
-
-        Dim param As String = InputBox(s2, s3, title)
+        Dim param As String = InputBox(tag, "Google検索", title)
 
         ' InputBox returns an empty string on cancel, so nothing opens.
         If param.Length > 0 Then
@@ -363,13 +359,8 @@ Partial Public Class Form1
         End If
 
         Dim msgbox_str As String = ""
-        Dim c1 As String = ""
-        Dim startt As String = ""
         Dim d1 As Integer = 0
         Try
-            Dim str1 As String = reserve_list(rowindex)._title
-            startt = reserve_list(rowindex).startt
-            Dim str3 As String = reserve_list(rowindex)._title
             log1write(reserve_list(rowindex)._title & "の予約を変更します。変更前=" & reserve_list(rowindex)._enable, 0)
             If silent = 0 Then Windows.Forms.Cursor.Current = Cursors.WaitCursor
             ' reserveOnOff_doing blocks a second change while one is running. It is cleared at
@@ -381,15 +372,9 @@ Partial Public Class Form1
                     If d1 = 0 Then rtn = 1
                 ElseIf reserve_list(rowindex)._app = "Tvmaid" Then
                     If reserve_list(rowindex)._n_yid.Length > 0 Then
-                        Dim n_cng As String
-                        If reserve_list(rowindex)._enable = "○" Then
-                            n_cng = "0"
-                        ElseIf reserve_list(rowindex)._enable = "×" Then
-                            n_cng = "2"
-                        End If
                         Dim c6 As String = Tvmaid_change_reserve(reserve_list(rowindex)._n_yid, reserve_list(rowindex)._n_tvmaid_status)
                         If c6.Length > 0 Then
-                            reserve_list = get_TvRock_reserve_all(c1)
+                            reserve_list = get_TvRock_reserve_all("")
                             show_grid_reserve()
                             rtn = 1
                         Else
@@ -408,7 +393,7 @@ Partial Public Class Form1
                         Dim c6 As Integer = EdcbReserveSource.EDCB_change_reserve(reserve_list(rowindex)._n_eid, n_cng)
                         ' Only a result of 1 counts as success.
                         If c6 = 1 Then
-                            reserve_list = get_TvRock_reserve_all(c1)
+                            reserve_list = get_TvRock_reserve_all("")
                             show_grid_reserve()
                             rtn = 1
                         Else

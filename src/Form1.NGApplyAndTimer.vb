@@ -535,7 +535,6 @@ Partial Public Class Form1
             Dim t_s2 As String
             Dim t_s3 As String
             Dim t_s4 As String
-            Dim t_s5 As String
             Dim t_sx As Integer
             Dim i As Integer
             Dim j As Integer
@@ -544,7 +543,6 @@ Partial Public Class Form1
             t_s2 = NGword_s2
             t_s3 = NGword_s3
             t_s4 = NGword_s4
-            t_s5 = NGword_s5
             t_sx = NGword_sx
             ' Nonzero s2 or s4 means the stored station or hour text begins with "<>".
             If t_s2.Length > 0 Then t_s1 = "<>" & t_s1
@@ -584,13 +582,10 @@ Partial Public Class Form1
         If OKword_s0.Length > 0 Or OKword_s1 > 0 Then
             'ｏｋワード行反転
             Dim t_s0 As String
-            Dim t_s1 As Integer
-
             Dim t_sx As Integer
             Dim i As Integer
             Dim j As Integer
             t_s0 = OKword_s0
-            t_s1 = OKword_s1
             t_sx = OKword_sx
             OKword_s0 = ""
             OKword_s1 = 0

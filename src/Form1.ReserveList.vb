@@ -299,11 +299,10 @@ Partial Public Class Form1
                             ' dropped. Rows still showing "番組情報取得" are dropped too.
                             If strDispDate.IndexOf("番組情報取得") < 0 And st > 0 And et > 0 And str_q.Length > 0 And strChannel.Length > 0 Then
                                 ReDim Preserve spreserve3(cnt)
-                                Dim tmpstr = line
                                 ' A "<" is put in front and every tag becomes "<>", so the text
                                 ' between tags can be walked in order. pms counts only non-empty
                                 ' pieces.
-                                tmpstr = System.Text.RegularExpressions.Regex.Replace("<" & tmpstr, "<.*?>", "<>")
+                                Dim tmpstr As String = System.Text.RegularExpressions.Regex.Replace("<" & line, "<.*?>", "<>")
                                 Dim pos As Integer = tmpstr.IndexOf("<>")
                                 Dim pms As Integer = 0
                                 Do While pos >= 0
