@@ -209,7 +209,7 @@ Module 共通変数
     End Structure
     Public textcolor As System.Drawing.Color = System.Drawing.Color.Black
     ''' <summary>
-    ''' Same colour as BackColor_Default, parsed once from its hex string.
+    ''' The default of BackColor_Default, parsed once; a later ini value does not change it.
     ''' </summary>
-    Public cellbackcolor As System.Drawing.Color = CType(New System.Drawing.ColorConverter().ConvertFromString("#f0f0f8"), System.Drawing.Color)
+    Public cellbackcolor As System.Drawing.Color = CType(New System.Drawing.ColorConverter().ConvertFromString(BackColor_Default), System.Drawing.Color)
 End Module

@@ -96,11 +96,11 @@ Partial Public Class Form1
         doubleBuffered.SetValue(DataGridViewReserve, True, Nothing)
 
         Me.StartPosition = FormStartPosition.Manual
-        ' Width is capped at 1920. On a 2560-wide screen the window is 1920 wide at the top left,
-        ' with the full working-area height.
+        ' Width is capped at PrimaryWidth (1920). On a 2560-wide screen the window is 1920 wide at
+        ' the top left, with the full working-area height.
         Dim w As Integer = Screen.PrimaryScreen.WorkingArea.Width
-        If w > 1920 Then
-            w = 1920
+        If w > PrimaryWidth Then
+            w = PrimaryWidth
         End If
         Me.DesktopLocation = New Drawing.Point(0, 0)
         Me.Size = New Size(w, Screen.PrimaryScreen.WorkingArea.Height)
