@@ -216,20 +216,20 @@ Partial Public Class Form1
                         Dim line As String = html.Substring(i1, i2 - i1)    '行データを抜き出す
                         Dim p1 As Integer = 0
                         Dim p2 As Integer = line.Length - 1
-                        Dim strDispName As String = Instr_pickup(line, """>", "</a>", p1, p2)
-                        Dim strDispDate As String = Instr_pickup(line, "<b>", "</b>", p1, p2)
+                        Dim strEnable As String = Instr_pickup(line, """>", "</a>", p1, p2)
+                        Dim strTitle As String = Instr_pickup(line, "<b>", "</b>", p1, p2)
 
                         ' When the first bold text looks like a date range, the title is the next
                         ' bold text after "～".
-                        If strDispDate.IndexOf("月") > 0 And strDispDate.IndexOf("日") > 0 And strDispDate.IndexOf("～") > 0 Then
+                        If strTitle.IndexOf("月") > 0 And strTitle.IndexOf("日") > 0 And strTitle.IndexOf("～") > 0 Then
                             Dim p1_datestr As Integer = line.IndexOf("～", p1)
                             If p1_datestr > 0 And p1_datestr < p2 Then
-                                strDispDate = Instr_pickup(line, "<b>", "</b>", p1_datestr, p2)
+                                strTitle = Instr_pickup(line, "<b>", "</b>", p1_datestr, p2)
                             End If
                         End If
 
-                        Dim strChannel As String = Instr_pickup(line, "<a href=""list?i=", "&", p1, p2)
-                        Dim str_q As String = Instr_pickup(line, "q=", """", p1, p2)
+                        Dim strYid As String = Instr_pickup(line, "<a href=""list?i=", "&", p1, p2)
+                        Dim strChannel As String = Instr_pickup(line, "q=", """", p1, p2)
                         Dim spstr As Integer = line.IndexOf(") ", p1)
                         ' This finds the ">" just before the date and time text of the row.
                         spstr = line.LastIndexOf(">", spstr + 1)
@@ -237,37 +237,37 @@ Partial Public Class Form1
                         If spstr > p1 And spstr < p2 Then
 
                             Dim dispeven_lin As String = ">" & Instr_pickup(line, ">", "<", spstr, p2) & "<"
-                            Dim kyuko As Integer = 0
-                            Dim kyuko2 As Integer = 0
+                            Dim next_day1 As Integer = 0
+                            Dim next_day2 As Integer = 0
                             ' Worked example: ">5月3日(土) 25:30～26:00<" gives month 5, day 3, start
                             ' "1:30" and end "2:00". Both are flagged as next-day, so the result
                             ' is 4 May 1:30 to 2:00.
                             Dim month1 As Integer = Val(Instr_pickup(dispeven_lin, ">", "月", 0, Integer.MaxValue))
-                            Dim strday1 As Integer = Val(Instr_pickup(dispeven_lin, "月", "日", 0, Integer.MaxValue))
+                            Dim day1 As Integer = Val(Instr_pickup(dispeven_lin, "月", "日", 0, Integer.MaxValue))
                             Dim hourms1 As String = Instr_pickup(dispeven_lin, ") ", "～", 0, Integer.MaxValue)
                             If Val(hourms1) >= 24 Then
                                 hourms1 = FixHourOver24(hourms1)
-                                kyuko = 1
+                                next_day1 = 1
                             End If
                             Dim hourms2 As String = Instr_pickup(dispeven_lin, "～", "<", 0, Integer.MaxValue)
                             If Val(hourms2) >= 24 Then
                                 hourms2 = FixHourOver24(hourms2)
-                                kyuko2 = 1
+                                next_day2 = 1
                             End If
                             Dim base_year As String = Year(Now).ToString
-                            Dim timestr1 As String = base_year & "/" & month1 & "/" & strday1 & " " & hourms1
-                            Dim timestr2 As String = base_year & "/" & month1 & "/" & strday1 & " " & hourms2
+                            Dim timestr1 As String = base_year & "/" & month1 & "/" & day1 & " " & hourms1
+                            Dim timestr2 As String = base_year & "/" & month1 & "/" & day1 & " " & hourms2
                             Dim timed1 As Date
                             Dim timed2 As Date
                             Dim st As Integer = 0
                             Dim et As Integer = 0
                             Try
                                 timed1 = CDate(timestr1)
-                                If kyuko = 1 Then
+                                If next_day1 = 1 Then
                                     timed1 = DateAdd(DateInterval.Day, 1, timed1)
                                 End If
                                 timed2 = CDate(timestr2)
-                                If kyuko2 = 1 Then
+                                If next_day2 = 1 Then
                                     timed2 = DateAdd(DateInterval.Day, 1, timed2)
                                 End If
                                 st = time2unix(timed1)
@@ -292,12 +292,12 @@ Partial Public Class Form1
                                     et += 86400
                                 Loop
                             Catch ex As Exception
-                                log1write("【エラー】不正な日付です。" & strDispDate & " d1_str=" & timestr1 & " d2_str=" & timestr2, 0)
+                                log1write("【エラー】不正な日付です。" & strTitle & " d1_str=" & timestr1 & " d2_str=" & timestr2, 0)
                             End Try
 
                             ' A date that failed to parse leaves st or et at 0, and that row is
                             ' dropped. Rows still showing "番組情報取得" are dropped too.
-                            If strDispDate.IndexOf("番組情報取得") < 0 And st > 0 And et > 0 And str_q.Length > 0 And strChannel.Length > 0 Then
+                            If strTitle.IndexOf("番組情報取得") < 0 And st > 0 And et > 0 And strChannel.Length > 0 And strYid.Length > 0 Then
                                 ReDim Preserve spreserve3(cnt)
                                 ' A "<" is put in front and every tag becomes "<>", so the text
                                 ' between tags can be walked in order. pms counts only non-empty
@@ -360,10 +360,10 @@ Partial Public Class Form1
                                 End If
 
                                 spreserve3(cnt)._app = "TvRock"
-                                spreserve3(cnt)._enable = strDispName
+                                spreserve3(cnt)._enable = strEnable
                                 spreserve3(cnt)._yoyakunichiji = Instr_pickup(dispeven_lin, ">", "<", 0, p2)
-                                spreserve3(cnt)._channel = str_q
-                                spreserve3(cnt)._title = strDispDate
+                                spreserve3(cnt)._channel = strChannel
+                                spreserve3(cnt)._title = strTitle
                                 ' These two colour codes in the row mark a tuner clash. A device
                                 ' listed in NoMail_tuner_name is not flagged IsDouble. Its row
                                 ' goes into the mail text instead.
@@ -392,7 +392,7 @@ Partial Public Class Form1
                                     spreserve3(cnt)._kensaku = "-"
                                 End If
                                 'yid
-                                spreserve3(cnt).yid = strChannel
+                                spreserve3(cnt).yid = strYid
                                 '予約解除ログからNGワードを取得
                                 spreserve3(cnt).NoReserveByNGword = ""
                                 ' Only disabled ("×") rows get a cancel reason and the keyword
