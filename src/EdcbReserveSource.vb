@@ -12,22 +12,22 @@ Module EdcbReserveSource
     Private host2ip_last As String = ""
 
     Public Sub get_station_program_EDCB_reserve_all(ByRef r() As 共通変数.spReserve3structure) ’録画予約取得
-        Dim arrs As String
-        Dim j As UInteger
+        Dim ip As String
+        Dim port As UInteger
 
         ' Does nothing unless a server URL is set and the channel list is loaded. r is then left
         ' as it was.
         If TVRV_EDCB_URL.Length > 0 AndAlso M_TVTest.ch_list IsNot Nothing Then
             Try
                 '予約チェック（クイック予約）
-                arrs = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
-                arrs = host2ip(arrs)
-                ' The port is fixed at 4510 whatever port the URL carries, so the Val(j) > 0 check
+                ip = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
+                ip = host2ip(ip)
+                ' The port is fixed at 4510 whatever port the URL carries, so the Val(port) > 0 check
                 ' always passes.
-                j = 4510
-                If arrs.Length > 0 And Val(j) > 0 Then '0件だとsocket誤動作
+                port = 4510
+                If ip.Length > 0 And Val(port) > 0 Then '0件だとsocket誤動作
                     EDCB_cmd.SetSendMode(True)
-                    EDCB_cmd.SetNWSetting(arrs, j)
+                    EDCB_cmd.SetNWSetting(ip, port)
                     Dim vl As New List(Of CtrlCmdCLI.Def.ReserveData)
 
                     If EDCB_cmd.SendEnumReserve(vl) = 1 Then ' CMD_SUCCESS = 1UL
@@ -176,17 +176,17 @@ Module EdcbReserveSource
 
     Public Function EDCB_change_reserve(eid As String, status As Integer) As Integer '録画予約変更
         Dim ret As Integer = 0
-        Dim arrs As String = ""
+        Dim ip As String = ""
         If TVRV_EDCB_URL.Length > 0 AndAlso M_TVTest.ch_list IsNot Nothing Then
             Try
                 '予約チェック（クイック予約）
-                arrs = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
-                arrs = host2ip(arrs)
-                Dim j As String = ""
-                j = 4510
-                If arrs.Length > 0 And Val(j) > 0 Then '0件だとsocket誤動作
+                ip = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
+                ip = host2ip(ip)
+                Dim port As String = ""
+                port = 4510
+                If ip.Length > 0 And Val(port) > 0 Then '0件だとsocket誤動作
                     EDCB_cmd.SetSendMode(True)
-                    EDCB_cmd.SetNWSetting(arrs, j)
+                    EDCB_cmd.SetNWSetting(ip, port)
 
                     Dim vl As New List(Of CtrlCmdCLI.Def.ReserveData)
 
@@ -238,17 +238,17 @@ Module EdcbReserveSource
     End Function
     Private Function EDCB_get_sample_reserve() As CtrlCmdCLI.Def.ReserveData
         Dim ret As CtrlCmdCLI.Def.ReserveData = Nothing
-        Dim arrs As String = ""
+        Dim ip As String = ""
         If TVRV_EDCB_URL.Length > 0 AndAlso M_TVTest.ch_list IsNot Nothing Then
             Try
                 '予約チェック（クイック予約）
-                arrs = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
-                arrs = host2ip(arrs)
-                Dim j As String = ""
-                j = 4510
-                If arrs.Length > 0 And Val(j) > 0 Then '0件だとsocket誤動作
+                ip = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
+                ip = host2ip(ip)
+                Dim port As String = ""
+                port = 4510
+                If ip.Length > 0 And Val(port) > 0 Then '0件だとsocket誤動作
                     EDCB_cmd.SetSendMode(True)
-                    EDCB_cmd.SetNWSetting(arrs, j)
+                    EDCB_cmd.SetNWSetting(ip, port)
 
                     Dim vl As New List(Of CtrlCmdCLI.Def.ReserveData)
 
@@ -277,7 +277,7 @@ Module EdcbReserveSource
 
     Private Function EDCB_get_PG_by_eid(p_sid As Integer, p_eid As String, p_station As String) As CtrlCmdCLI.Def.EpgEventInfo
         Dim pg As CtrlCmdCLI.Def.EpgEventInfo = Nothing
-        Dim arrs As String = ""
+        Dim ip As String = ""
         If TVRV_EDCB_URL.Length > 0 AndAlso M_TVTest.ch_list IsNot Nothing Then
             Try
                 Dim p_sid2 As Long = 0
@@ -289,13 +289,13 @@ Module EdcbReserveSource
                     p_sid2 = M_TVTest.ch_list(r).nid * 256L * 256L * 256L * 256L + M_TVTest.ch_list(r).tsid * 256L * 256L + M_TVTest.ch_list(r).sid
                 End If
                 '予約チェック（クイック予約）
-                arrs = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
-                arrs = host2ip(arrs)
-                Dim j As String = ""
-                j = 4510
-                If arrs.Length > 0 And Val(j) > 0 Then '0件だとsocket誤動作
+                ip = Instr_pickup(TVRV_EDCB_URL, "://", ":", 0, Integer.MaxValue)
+                ip = host2ip(ip)
+                Dim port As String = ""
+                port = 4510
+                If ip.Length > 0 And Val(port) > 0 Then '0件だとsocket誤動作
                     EDCB_cmd.SetSendMode(True)
-                    EDCB_cmd.SetNWSetting(arrs, j)
+                    EDCB_cmd.SetNWSetting(ip, port)
                     Dim vl As New List(Of CtrlCmdCLI.Def.EpgEventInfo)
 
                     If EDCB_cmd.SendEnumPgInfo(CULng(p_sid2), vl) = 1 Then ' CMD_SUCCESS = 1UL
