@@ -274,8 +274,8 @@ Partial Public Class Form1
     ''' <param name="a">1=YL履歴 2=NG履歴</param>
     ''' <remarks></remarks>
     Sub F_write_rireki(ByVal a As Integer)
-        ' hensuu is indexed by category, so a must stay within 0 to 200.
-        Dim hensuu(200) As Integer
+        ' category_count is indexed by category, so a must stay within 0 to 200.
+        Dim category_count(200) As Integer
         If rireki_listmax <= 0 Then : Exit Sub : End If
         Dim i As Integer = 0
         Dim who As Integer = -1
@@ -323,10 +323,10 @@ Partial Public Class Form1
                             ' the new one on top. With rireki_listmax 5 and six older entries,
                             ' four are kept and the category holds five. Entries of other
                             ' categories pass through untouched.
-                            If hensuu(a) < rireki_listmax - 1 Then
+                            If category_count(a) < rireki_listmax - 1 Then
                                 tmpstr = tmpstr & rireki(i) & vbCrLf
                             End If
-                            hensuu(a) = hensuu(a) + 1
+                            category_count(a) = category_count(a) + 1
                         Else
                             tmpstr = tmpstr & rireki(i) & vbCrLf
                         End If

@@ -333,26 +333,26 @@ Partial Public Class Form1
                 NGword_s0 = NGword_list(i).NGword
                 NGword_s1 = NGword_list(i).NGstation
                 NGword_s3 = NGword_list(i).NGhour
-                Dim s93 As String = ""
-                If OKwordAddDay > 0 Then s93 = OKwordAddDay.ToString & "日間"
-                Dim funi As Integer = 0
+                Dim days_str As String = ""
+                If OKwordAddDay > 0 Then days_str = OKwordAddDay.ToString & "日間"
+                Dim add_okword As Integer = 0
                 If silent = 1 Then
-                    funi = 1
+                    add_okword = 1
                 Else
                     ' Defaults to No, so pressing Enter does not add an OK word.
-                    Dim b1 As DialogResult = MessageBox.Show("この番組はNGワード「" & NGword_list(i).NGword & "」にヒットしています" & vbCrLf & s93 & "自動的に無効にならないようOKワードに番組名を追加しますか？", "OKワード追加", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
-                    If b1 = Windows.Forms.DialogResult.Yes Then funi = 1
+                    Dim b1 As DialogResult = MessageBox.Show("この番組はNGワード「" & NGword_list(i).NGword & "」にヒットしています" & vbCrLf & days_str & "自動的に無効にならないようOKワードに番組名を追加しますか？", "OKワード追加", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
+                    If b1 = Windows.Forms.DialogResult.Yes Then add_okword = 1
                 End If
 
-                If funi = 1 Then
-                    Dim qq As Integer = 0
-                    If OKword_list IsNot Nothing Then qq = OKword_list.Length
+                If add_okword = 1 Then
+                    Dim new_index As Integer = 0
+                    If OKword_list IsNot Nothing Then new_index = OKword_list.Length
                     ' Grows the list by one; a Nothing list becomes a one-element array.
-                    ReDim Preserve OKword_list(qq)
-                    OKword_list(qq).OKword = escape_seikihyougen(reserve_list(rowindex)._title)
+                    ReDim Preserve OKword_list(new_index)
+                    OKword_list(new_index).OKword = escape_seikihyougen(reserve_list(rowindex)._title)
                     ' The OK word expires OKwordAddDay days from now. With 0, the message
                     ' leaves out the day count.
-                    OKword_list(qq).limit_time = time2unix(DateAdd(DateInterval.Day, OKwordAddDay, Now))
+                    OKword_list(new_index).limit_time = time2unix(DateAdd(DateInterval.Day, OKwordAddDay, Now))
                     show_grid_OKword()
                 End If
             End If
@@ -372,8 +372,8 @@ Partial Public Class Form1
                     If d1 = 0 Then rtn = 1
                 ElseIf reserve_list(rowindex)._app = "Tvmaid" Then
                     If reserve_list(rowindex)._n_yid.Length > 0 Then
-                        Dim c6 As String = Tvmaid_change_reserve(reserve_list(rowindex)._n_yid, reserve_list(rowindex)._n_tvmaid_status)
-                        If c6.Length > 0 Then
+                        Dim answer As String = Tvmaid_change_reserve(reserve_list(rowindex)._n_yid, reserve_list(rowindex)._n_tvmaid_status)
+                        If answer.Length > 0 Then
                             reserve_list = get_TvRock_reserve_all("")
                             show_grid_reserve()
                             rtn = 1
@@ -390,9 +390,9 @@ Partial Public Class Form1
                         ElseIf reserve_list(rowindex)._enable = "×" Then
                             n_cng = "1"
                         End If
-                        Dim c6 As Integer = EdcbReserveSource.EDCB_change_reserve(reserve_list(rowindex)._n_eid, n_cng)
+                        Dim result As Integer = EdcbReserveSource.EDCB_change_reserve(reserve_list(rowindex)._n_eid, n_cng)
                         ' Only a result of 1 counts as success.
-                        If c6 = 1 Then
+                        If result = 1 Then
                             reserve_list = get_TvRock_reserve_all("")
                             show_grid_reserve()
                             rtn = 1

@@ -19,7 +19,7 @@ Partial Public Class Form1
         Dim cnt_disable_minutes_fail As Integer
         Dim cnt_disable_NGword As Integer
         Dim cnt_disable_NGword_fail As Integer
-        Dim reserve_mode2 As Integer
+        Dim double_found As Integer
 
         If silent = 0 Then
             LabelWorking.Top = Int(Me.Height / 2) - Int(LabelWorking.Height / 2) - 1
@@ -74,17 +74,17 @@ Partial Public Class Form1
                                 '後ろから検索
                                 If x > 0 Then
                                     '前週の同じ番組（新）をチェック
-                                    reserve_mode2 = 0
+                                    double_found = 0
                                     For tt = x - 1 To 0 Step -1
                                         If 共通変数.reserve_list(tt)._app = 共通変数.reserve_list(x)._app And 共通変数.reserve_list(tt)._channel = 共通変数.reserve_list(x)._channel _
                                             And 共通変数.reserve_list(tt)._title = 共通変数.reserve_list(x)._title And 共通変数.reserve_list(tt)._enable = "○" _
                                             And 共通変数.reserve_list(x).startt - 共通変数.reserve_list(tt).startt < 594000 Then
-                                            reserve_mode2 = 1
+                                            double_found = 1
                                             Exit For
                                         End If
                                     Next
 
-                                    If reserve_mode2 = 1 Then
+                                    If double_found = 1 Then
                                         If doTvRock_wait = 1 Then
                                             System.Threading.Thread.Sleep(共通変数.TvRock_wait)
                                         End If
@@ -316,17 +316,17 @@ Partial Public Class Form1
         Dim tary2() As String
         Dim t_min As Integer
         Dim t_max As Integer
-        Dim reserve_mode As Integer
+        Dim invert As Integer
 
         rtn_cnt = 0
         x = 0
         dhours = dhours.Replace("|", ",")
         dhours = dhours.Replace(" or ", ",").Replace(" OR ", ",")
 
-        reserve_mode = 0
+        invert = 0
         If dhours.IndexOf("<>") >= 0 Then
             '  逆引きセット
-            reserve_mode = 1
+            invert = 1
             dhours = dhours.Replace("<>", "")
         End If
 
@@ -381,7 +381,7 @@ Partial Public Class Form1
 
         ' "<>" anywhere inverts the whole list. "<>" alone matches every hour, and an empty string
         ' matches none.
-        If reserve_mode = 1 Then
+        If invert = 1 Then
             If rtn_cnt > 0 Then
                 rtn_cnt = 0
             Else
@@ -407,17 +407,17 @@ Partial Public Class Form1
         Dim rtn_cnt As Integer
         Dim x As Integer
         Dim tary() As String
-        Dim reserve_mode As Integer
+        Dim invert As Integer
 
         rtn_cnt = 0
         x = 0
         checkstr = checkstr.Replace("|", ",")
         checkstr = checkstr.Replace(" or ", ",").Replace(" OR ", ",")
 
-        reserve_mode = 0
+        invert = 0
         If checkstr.IndexOf("<>") >= 0 Then
             '  逆引きセット
-            reserve_mode = 1
+            invert = 1
             checkstr = checkstr.Replace("<>", "")
         End If
         tary = checkstr.Split(",")
@@ -432,7 +432,7 @@ Partial Public Class Form1
 
         ' As with hours, "<>" inverts the result, so "<>" alone matches every station and an empty
         ' list matches none.
-        If reserve_mode = 1 Then
+        If invert = 1 Then
             If rtn_cnt > 0 Then
                 rtn_cnt = 0
             Else

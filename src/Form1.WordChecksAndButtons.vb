@@ -7,7 +7,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function check_reserve_trouble(ByRef after_list() As spReserve3structure, ByVal rowindex As Integer) As String
         Dim s As String = ""
-        Dim org As String = ""
+        Dim sep As String = ""
 
         If after_list Is Nothing Then Return s
         If reserve_list Is Nothing Then Return s
@@ -36,13 +36,13 @@ Partial Public Class Form1
                         If i = rowindex And after_list(i)._enable = reserve_list(order_index)._enable Then
                             '変更されていない
                             log1write("【エラー】予約が変更されていません。" & reserve_list(order_index)._enable & "→" & after_list(i)._enable & " " & after_list(i)._yoyakunichiji & " " & after_list(i)._title, 0)
-                            s = s & i.ToString & org
-                            org = ","
+                            s = s & i.ToString & sep
+                            sep = ","
                         ElseIf Not i = rowindex And after_list(i)._enable <> reserve_list(order_index)._enable Then
                             '変更されていないはずの物が変更されてしまった
                             log1write("【エラー】関係無い予約が変更されています。" & reserve_list(order_index)._num & " " & reserve_list(order_index)._enable & "→" & after_list(i)._enable & " " & after_list(i)._yoyakunichiji & " " & after_list(i)._title, 0)
-                            s = s & i.ToString & org
-                            org = ","
+                            s = s & i.ToString & sep
+                            sep = ","
                         End If
                     Else
                         log1write("【警告】存在するはずの予約が見つかりません。次の予約が追加されたようです。" & after_list(i)._enable & " " & after_list(i)._yoyakunichiji & " " & after_list(i)._title, 0)

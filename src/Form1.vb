@@ -239,14 +239,14 @@ Partial Public Class Form1
                                     ' A disabled reservation is only reported when no enabled
                                     ' reservation has exactly the same title and no file in the
                                     ' video folder matches it. Either one counts as covered.
-                                    Dim researve_sakuraku_flag As Integer = 0
+                                    Dim covered_flag As Integer = 0
                                     For d As Integer = 0 To reserve_list.Length - 1
                                         If reserve_list(d)._title = reserve_list(r)._title And reserve_list(d)._enable = "○" Then
-                                            researve_sakuraku_flag = 1
+                                            covered_flag = 1
                                             Exit For
                                         End If
                                     Next
-                                    If researve_sakuraku_flag = 0 And Video_fi IsNot Nothing Then
+                                    If covered_flag = 0 And Video_fi IsNot Nothing Then
                                         For f As Integer = 0 To Video_fi.Length - 1
                                             ' A file counts as a recording if its name contains
                                             ' the title followed by "." or " (". When the folder
@@ -254,12 +254,12 @@ Partial Public Class Form1
                                             ' skipped and only the enabled-duplicate test applies.
                                             If Video_fi(f).IndexOf(reserve_list(r)._title & ".") >= 0 Or Video_fi(f).IndexOf(reserve_list(r)._title & " (") >= 0 Then
                                                 '録画してる
-                                                researve_sakuraku_flag = 1
+                                                covered_flag = 1
                                                 Exit For
                                             End If
                                         Next
                                     End If
-                                    If researve_sakuraku_flag = 0 Then
+                                    If covered_flag = 0 Then
                                         ' One line per reservation, for example "12 - 3/05 9:30
                                         ' 【channel】 title". The month is not padded but the day
                                         ' is.

@@ -130,7 +130,7 @@ Module モジュール_パターンマッチ
     Function M_is_match_and_or(ByVal title As String, ByVal key_str As String) As Integer
         Dim ret As Integer = 0
         Dim i As Integer = 0
-        Dim aaarr As String() = Nothing
+        Dim key_arr As String() = Nothing
         Dim and_instr As Integer = 0
         Dim match_count As Integer
 
@@ -145,14 +145,14 @@ Module モジュール_パターンマッチ
             If key_str.IndexOf(" OR ") >= 0 Then 'ORの時必ずO worD の様に大文字で区切る仕様
 
                 and_instr = 1
-                aaarr = key_str.Split(" ")
-                For i = 0 To aaarr.Length - 1
-                    If aaarr(i).IndexOf(" ") >= 0 Then
+                key_arr = key_str.Split(" ")
+                For i = 0 To key_arr.Length - 1
+                    If key_arr(i).IndexOf(" ") >= 0 Then
                         ret = -1
                         Return ret
                     End If
                 Next
-                aaarr = Array.FindAll(aaarr, Function(w) w <> "OR") '演算子のORは語として照合しない
+                key_arr = Array.FindAll(key_arr, Function(w) w <> "OR") '演算子のORは語として照合しない
 
             Else
                 If key_str.IndexOf("and ") = 0 Or key_str.IndexOf("AND ") = 0 Then
@@ -161,15 +161,15 @@ Module モジュール_パターンマッチ
                 key_str = key_str.Replace(" and ", " AND ")
                 key_str = key_str.Replace(" AND ", " ")
                 key_str = M_cut_double_space(key_str)
-                aaarr = key_str.Split(" ")
+                key_arr = key_str.Split(" ")
             End If
             match_count = 0
-            For i = 0 To aaarr.Length - 1
-                If aaarr.Length > 0 Then
+            For i = 0 To key_arr.Length - 1
+                If key_arr.Length > 0 Then
                     ' "*" matches any title, and "%$" is a bracketed group already found true.
-                    If aaarr(i) = "*" Then
+                    If key_arr(i) = "*" Then
                         match_count += 1
-                    ElseIf System.Text.RegularExpressions.Regex.IsMatch(title, escape_seikihyougen(aaarr(i))) Or aaarr(i) = "%$" Then
+                    ElseIf System.Text.RegularExpressions.Regex.IsMatch(title, escape_seikihyougen(key_arr(i))) Or key_arr(i) = "%$" Then
                         match_count += 1
                     End If
                 Else
@@ -179,7 +179,7 @@ Module モジュール_パターンマッチ
             Next
 
             If and_instr = 0 Then 'AND または単独キーワード
-                If match_count = aaarr.Length Then
+                If match_count = key_arr.Length Then
                     ret = 1
                 End If
             ElseIf and_instr = 1 Then 'OR
