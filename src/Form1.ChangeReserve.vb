@@ -93,14 +93,7 @@ Partial Public Class Form1
                             Dim txt As String
                             Dim kword As String
 
-                            Dim url As String = TVRV_TVMAID_URL
-                            Dim j As Integer = TVRV_TVMAID_URL.IndexOf("://")
-                            If j > 0 Then
-                                j = (TVRV_TVMAID_URL & " ").IndexOf("/", j + 3)
-                                If j > 0 Then
-                                    url = TVRV_TVMAID_URL.Substring(0, j)
-                                End If
-                            End If
+                            Dim url As String = Tvmaid_base_url()
                             Dim tablename As String = "auto_record"
                             ' A URL containing "maya", in any letter case, reads auto_reserve
                             ' instead of auto_record.

@@ -8,7 +8,7 @@ Module M_Tvmaid
     Private Const TVMAID_UA As String = "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 5.1; Trident/4.0; .NET CLR 2.0.50727; .NET CLR 3.0.04506.30; .NET CLR 3.0.04506.648)"
 
     'TVRV_TVMAID_URLの http://host:port の部分
-    Private Function Tvmaid_base_url() As String
+    Public Function Tvmaid_base_url() As String
         Dim url As String = TVRV_TVMAID_URL
         Dim j As Integer = TVRV_TVMAID_URL.IndexOf("://")
         If j > 0 Then
