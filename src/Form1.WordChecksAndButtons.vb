@@ -342,7 +342,7 @@ Partial Public Class Form1
             If DataGridViewOKword.Rows(r).Cells(c).Value IsNot Nothing Then
                 s = DataGridViewOKword.Rows(r).Cells(c).Value & ""
             End If
-            If c = 0 And r = 0 And s.Length > 0 And start_ok = 1 Then
+            If c = 0 And r = 0 And s.Length > 0 And start_ok = 1 And OKword_refreshing = 0 Then
                 OKword_s0 = DataGridViewOKword.Rows(r).Cells(0).Value & ""
                 OKword_s1 = 0
                 Try

@@ -30,8 +30,13 @@ Public Class FormJobTests
                        g.CurrentCell = g(0, 2)
                        App.Click(f, 1, 0)
                        Assert.Contains(App.Dialogs, Function(d) d.StartsWith("この番組はNGワード「クイズ」にヒットしています"))
-                       Assert.Equal("クイズの時間", f.DataGridViewOKword.Rows(1).Cells(0).Value)
+                       Assert.Equal("クイズの時間", f.DataGridViewOKword.Rows(0).Cells(0).Value)
                        Assert.True(App.WaitFor(Function() g.CurrentCell.RowIndex = 1, 3000))
+                       ' Close saves the OK word with its expiry OKwordAddDay (30) days ahead, at midnight of that day.
+                       f.Close()
+                       Dim saved As String() = App.ReadFile("OKword.txt").Split(vbTab)
+                       Assert.Equal("クイズの時間", saved(0))
+                       Assert.InRange((unix2time(Val(saved(1))) - Now).TotalDays, 29, 30)
                    End Sub, "104" & vbTab & "×" & vbTab & "TVPC" & vbTab & "PT3-T2" & vbTab & "追" & vbTab & "一" & vbTab & "録" & vbTab & "1 19:00" & vbTab & "1 19:30" & vbTab & "ＴＢＳ１" & vbTab & "クイズの時間" & vbTab & "0" & vbTab & "0" & vbLf)
     End Sub
 
